@@ -1,0 +1,92 @@
+Imports System.Web
+Imports System.Web.SessionState
+Imports System.IO
+Imports System.Security.Permissions
+
+Public Class [Global]
+    Inherits System.Web.HttpApplication
+
+#Region " Component Designer Generated Code "
+
+    Public Sub New()
+        MyBase.New()
+
+        'This call is required by the Component Designer.
+        InitializeComponent()
+
+        'Add any initialization after the InitializeComponent() call if needed
+
+    End Sub
+
+    'Required by the Component Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Component Designer
+    'It can be modified using the Component Designer.  Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+        components = New System.ComponentModel.Container()
+    End Sub
+
+#End Region
+
+    Sub Application_Start(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires when the application is started
+
+    End Sub
+
+    Sub Session_Start(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires when the session is started
+        Dim info, infotext As String
+        'specify the path of the file 
+        info = Server.MapPath("data\sqlconnection.txt")
+        Dim permission As New FileIOPermission(FileIOPermissionAccess.Write, info)
+
+        Try
+            permission.Demand()
+
+            ' If permission.Demand() throws SecurityException
+            ' the next line won't execute.
+            permission.AllFiles = FileIOPermissionAccess.AllAccess
+        Catch SecEx As System.Security.SecurityException
+
+        Catch e1 As Exception
+
+        End Try
+
+
+        'create a stream to read from the file 4.
+        Dim mystream As New StreamReader(info, True)
+        'read the line of text from the file.5.
+        conn = (mystream.ReadLine())
+
+
+        'close the stream6.
+        mystream.Close()
+    End Sub
+
+    Sub Application_BeginRequest(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires at the beginning of each request
+
+    End Sub
+
+    Sub Application_AuthenticateRequest(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires upon attempting to authenticate the use
+
+    End Sub
+
+    Sub Application_Error(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires when an error occurs
+
+    End Sub
+
+    Sub Session_End(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires when the session ends
+
+    End Sub
+
+    Sub Application_End(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires when the application ends
+
+    End Sub
+
+End Class
