@@ -1,6 +1,7 @@
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports Microsoft.Web.UI.WebControls
+Imports TreeNode = Microsoft.Web.UI.WebControls.TreeNode
 Imports System.Data
 Imports System.Data.SqlDbType
 Imports System.Web.HttpServerUtility
