@@ -3,9 +3,9 @@
 # stand-in on the port that src/data/sqlconnection.txt names, with its database in $DB (default
 # menu.db), fastcgi-mono-server4 on $PORT+1 and nginx on $PORT.
 set -eu
+DB=$(realpath "${DB:-$(dirname "$0")/menu.db}")
 cd "$(dirname "$0")"
 PORT=${PORT:-8080}
-DB=$(realpath "${DB:-menu.db}")
 dotnet build src/dynamicmenu.vbproj -nologo -v q
 dotnet build stubs/SqlServer/SqlServer.vbproj -nologo -v q
 run=$(mktemp -d)
