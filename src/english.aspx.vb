@@ -95,7 +95,7 @@ Partial Public Class english
             Else
                 div_cont = Me.divmenu
                 div_cont.InnerHtml = div_cont.InnerHtml & _
-                              "<li><a href=""" & ds.Tables("items").Rows(i)("path") & """>" & ds.Tables("items").Rows(i)("name") & "</a></li>"
+                              "<li><a href=""" & menuhref(ds.Tables("items").Rows(i)("path")) & """>" & ds.Tables("items").Rows(i)("name") & "</a></li>"
             End If
 
 
@@ -145,7 +145,7 @@ Partial Public Class english
 
                 div_cont = Me.divmenu
                 div_cont.InnerHtml = div_cont.InnerHtml & _
-                           "<li><a href=""" & strs.Tables("subitems").Rows(i)("path") & """>" & strs.Tables("subitems").Rows(i)("name") & "</a></li>"
+                           "<li><a href=""" & menuhref(strs.Tables("subitems").Rows(i)("path")) & """>" & strs.Tables("subitems").Rows(i)("name") & "</a></li>"
 
                 Dim rows As DataRow
                 rows = strs.Tables("subitems").Rows(i)

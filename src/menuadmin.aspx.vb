@@ -135,19 +135,21 @@ Public Class MenuAdmin
         newid = temp2.ID    'check it whether or not it is id
         sqlcmd.Connection = dbconn
         sqlcmd.Connection.Open()
-        sqlcmd.CommandText = "insert into menu values(@key,@name,@parentid,@url,null)"
-        sqlcmd.Parameters.Clear()
-        sqlcmd.Parameters.Add(New SqlParameter("@key", keyvalue))
-        sqlcmd.Parameters.Add(New SqlParameter("@name", txtname.Text))
-        sqlcmd.Parameters.Add(New SqlParameter("@parentid", newid))
-        sqlcmd.Parameters.Add(New SqlParameter("@url", txturl.Text))
-        sqlcmd.ExecuteNonQuery()
-        sqlcmd.Parameters.Clear()
-        str1 = "select max(id) from menu"
-        sqladp = New SqlClient.SqlDataAdapter(str1, conn)
-        sqladp.Fill(ds, "max")
-        node.ID = ds.Tables("max").Rows(0)(0)
-        sqlcmd.Connection.Close()
+        Try
+            sqlcmd.CommandText = "insert into menu values(@key,@name,@parentid,@url,null)"
+            sqlcmd.Parameters.Clear()
+            sqlcmd.Parameters.Add(New SqlParameter("@key", keyvalue))
+            sqlcmd.Parameters.Add(New SqlParameter("@name", txtname.Text))
+            sqlcmd.Parameters.Add(New SqlParameter("@parentid", newid))
+            sqlcmd.Parameters.Add(New SqlParameter("@url", txturl.Text))
+            sqlcmd.ExecuteNonQuery()
+            sqlcmd.Parameters.Clear()
+            'the id of this connection's insert, not of one that another request made since
+            sqlcmd.CommandText = "select @@identity"
+            node.ID = sqlcmd.ExecuteScalar()
+        Finally
+            sqlcmd.Connection.Close()
+        End Try
         txtname.Text = ""
 
     End Sub
@@ -222,14 +224,16 @@ Public Class MenuAdmin
         End If
         sqlcmd.Connection = dbconn
         sqlcmd.Connection.Open()
-        id = CType(TreeView1.GetNodeFromIndex(TreeView1.SelectedNodeIndex).ID, Integer)
-        sqlcmd.CommandText = "update  menu  set visible='false' where parentid =" & id & ""
-        sqlcmd.ExecuteNonQuery()
+        Try
+            id = CType(TreeView1.GetNodeFromIndex(TreeView1.SelectedNodeIndex).ID, Integer)
+            sqlcmd.CommandText = "update  menu  set visible='false' where parentid =" & id & ""
+            sqlcmd.ExecuteNonQuery()
 
-        sqlcmd.CommandText = "update  menu  set visible='false'   where id =" & id & ""
-        sqlcmd.ExecuteNonQuery()
-
-        sqlcmd.Connection.Close()
+            sqlcmd.CommandText = "update  menu  set visible='false'   where id =" & id & ""
+            sqlcmd.ExecuteNonQuery()
+        Finally
+            sqlcmd.Connection.Close()
+        End Try
         msg2.Text = "Done Successfully..."
         Response.Redirect("menuadmin.aspx")
     End Sub
@@ -248,14 +252,16 @@ Public Class MenuAdmin
         End If
         sqlcmd.Connection = dbconn
         sqlcmd.Connection.Open()
-        id = CType(TreeView1.GetNodeFromIndex(TreeView1.SelectedNodeIndex).ID, Integer)
-        sqlcmd.CommandText = "update  menu  set visible=null where parentid =" & id & ""
-        sqlcmd.ExecuteNonQuery()
+        Try
+            id = CType(TreeView1.GetNodeFromIndex(TreeView1.SelectedNodeIndex).ID, Integer)
+            sqlcmd.CommandText = "update  menu  set visible=null where parentid =" & id & ""
+            sqlcmd.ExecuteNonQuery()
 
-        sqlcmd.CommandText = "update  menu  set visible=null   where id =" & id & ""
-        sqlcmd.ExecuteNonQuery()
-
-        sqlcmd.Connection.Close()
+            sqlcmd.CommandText = "update  menu  set visible=null   where id =" & id & ""
+            sqlcmd.ExecuteNonQuery()
+        Finally
+            sqlcmd.Connection.Close()
+        End Try
         msg2.Text = "Done Successfully..."
         Response.Redirect("menuadmin.aspx")
     End Sub

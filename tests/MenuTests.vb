@@ -21,8 +21,8 @@ Public Class MenuTests
         site.AddMenu()
         Dim text As String = Menu(page)
         Assert.Contains(html, text)
-        Assert.Contains("<div id=""divmenu""><ul dir=ltr id=mainmenu><li><a href=""home.aspx"">Home</a></li><li><a href=""#"">About</a></li>" &
-                        "<ul><li><a href=""team.aspx"">Team</a></li><ul><li><a href=""alice.aspx"">Alice</a></li></ul></ul></ul></div>", text)
+        Assert.Contains("<div id=""divmenu""><ul dir=ltr id=mainmenu><li><a href=""home.aspx?a=1&amp;b=2"">Home</a></li><li><a href=""#"">About</a></li>" &
+                        "<ul><li><a href=""team.aspx"">Team</a></li><ul><li><a href=""alice.aspx?a=1&amp;b=2"">Alice</a></li></ul></ul></ul></div>", text)
     End Sub
 
     <Fact>

@@ -57,8 +57,8 @@ Public Class Site
 
     ' Two top-level items: Home, and About with the child Team, its child Alice, and the hidden child Old.
     Public Sub AddMenu()
-        Sql("insert into menu values (1, '0.0', 'Home', 0, 'home.aspx', null), (2, '0.1', 'About', 0, 'about.aspx', null), " &
-            "(3, '0.1.0', 'Team', 2, 'team.aspx', null), (4, '0.1.0.0', 'Alice', 3, 'alice.aspx', null), (5, '0.1.1', 'Old', 2, 'old.aspx', 'false')")
+        Sql("insert into menu values (1, '0.0', 'Home', 0, 'home.aspx?a=1&b=2', null), (2, '0.1', 'About', 0, 'about.aspx', null), " &
+            "(3, '0.1.0', 'Team', 2, 'team.aspx', null), (4, '0.1.0.0', 'Alice', 3, 'alice.aspx?a=1&b=2', null), (5, '0.1.1', 'Old', 2, 'old.aspx', 'false')")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
