@@ -64,10 +64,7 @@ Partial Public Class arabic
 
         Me.divmenu.InnerHtml = "<ul dir=ltr id=mainmenu>"
         Dim i As Integer
-        Dim ps As Integer
         Dim childs As Integer
-        Dim sid As String
-        Dim ds_row As DataRow
         Dim div_cont As HtmlGenericControl
 
         For i = 0 To ds.Tables("items").Rows.Count - 1
@@ -86,12 +83,7 @@ Partial Public Class arabic
                 div_cont.InnerHtml = div_cont.InnerHtml & _
                               "<li><a href=""#"">" & ds.Tables("items").Rows(i)("name") & "</a></li>"
 
-                ds_row = ds.Tables("items").Rows(i)
-                sid = "id"
-                ps = ds_row(sid)
-
-                getchildes(ps)
-                ds_row(sid) = ps
+                getchildes(ds.Tables("items").Rows(i)("id"))
             Else
                 div_cont = Me.divmenu
                 div_cont.InnerHtml = div_cont.InnerHtml & _
@@ -147,15 +139,7 @@ Partial Public Class arabic
                 div_cont.InnerHtml = div_cont.InnerHtml & _
                            "<li><a href=""" & menuhref(strs.Tables("subitems").Rows(i)("path")) & """>" & strs.Tables("subitems").Rows(i)("name") & "</a></li>"
 
-                Dim rows As DataRow
-                rows = strs.Tables("subitems").Rows(i)
-                Dim ssid As String
-                Dim xs As Integer
-                ssid = "id"
-                xs = rows(ssid)
-
-                getchildes(xs)
-                rows(ssid) = xs
+                getchildes(strs.Tables("subitems").Rows(i)("id"))
             Next
 
 
