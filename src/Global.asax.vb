@@ -36,7 +36,7 @@ Public Class [Global]
 
     Sub Session_Start(ByVal sender As Object, ByVal e As EventArgs)
         ' Fires when the session is started
-        Dim info, infotext As String
+        Dim info As String
         'specify the path of the file 
         info = Server.MapPath("data\sqlconnection.txt")
         Dim permission As New FileIOPermission(FileIOPermissionAccess.Write, info)

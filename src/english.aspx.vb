@@ -64,7 +64,6 @@ Partial Public Class english
 
         Me.divmenu.InnerHtml = "<ul dir=ltr id=mainmenu>"
         Dim i As Integer
-        Dim childs As Integer
         Dim div_cont As HtmlGenericControl
 
         For i = 0 To ds.Tables("items").Rows.Count - 1
@@ -119,27 +118,21 @@ Partial Public Class english
         Dim dsl As New DataSet("ds")
         sqladp.Fill(dsl, "subitems")
         Dim i As Integer
-        Dim strs As New DataSet
 
-        strs = dsl
-        Dim nrow As Integer
-        nrow = strs.Tables("subitems").Rows.Count
-
-        If Not strs.Tables("subitems").Rows.Count = 0 Then
+        If Not dsl.Tables("subitems").Rows.Count = 0 Then
             Dim div_cont As HtmlGenericControl
             div_cont = Me.divmenu
             div_cont.InnerHtml = div_cont.InnerHtml & _
                               "<ul>"
 
-            Dim subitem As New DataSet
-            For i = 0 To strs.Tables("subitems").Rows.Count - 1
+            For i = 0 To dsl.Tables("subitems").Rows.Count - 1
 
 
                 div_cont = Me.divmenu
                 div_cont.InnerHtml = div_cont.InnerHtml & _
-                           "<li><a href=""" & menuhref(strs.Tables("subitems").Rows(i)("path")) & """>" & strs.Tables("subitems").Rows(i)("name") & "</a></li>"
+                           "<li><a href=""" & menuhref(dsl.Tables("subitems").Rows(i)("path")) & """>" & dsl.Tables("subitems").Rows(i)("name") & "</a></li>"
 
-                getchildes(strs.Tables("subitems").Rows(i)("id"))
+                getchildes(dsl.Tables("subitems").Rows(i)("id"))
             Next
 
 

@@ -67,8 +67,6 @@ Public Class MenuAdmin
         End If
     End Sub
     Public Sub get_mains()
-        Dim main As String
-
         Dim node As New TreeNode
         Dim child As TreeNode
         node.Text = "Menu"
