@@ -41,11 +41,7 @@ Partial Public Class english
 
 
         If Not IsPostBack Then
-            If Not IsPostBack Then
-                drawMenu()
-
-
-            End If
+            drawMenu()
         End If
     End Sub
 
