@@ -54,13 +54,13 @@ Public Class [Global]
         End Try
 
 
-        'create a stream to read from the file 4.
+        'create a stream to read from the file
         Dim mystream As New StreamReader(info, True)
-        'read the line of text from the file.5.
+        'read the line of text from the file
         conn = (mystream.ReadLine())
 
 
-        'close the stream6.
+        'close the stream
         mystream.Close()
     End Sub
 
