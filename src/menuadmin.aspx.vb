@@ -116,21 +116,21 @@ Public Class MenuAdmin
         'this code will add new folder to selected node
         'test for key and add value for it.
         Dim value As String
-        Dim newid As Integer
+        Dim parentid As Integer
 
         Dim node As New TreeNode
         node.Text = txtname.Text
         Dim index As String = TreeView1.SelectedNodeIndex
-        Dim temp2 As New TreeNode
-        temp2 = TreeView1.GetNodeFromIndex(index)
-        temp2.Nodes.Add(node)
+        Dim parentnode As TreeNode
+        parentnode = TreeView1.GetNodeFromIndex(index)
+        parentnode.Nodes.Add(node)
 
-        temp2.Expanded = True
+        parentnode.Expanded = True
         'set NODE to PARENTID
-        value = temp2.Nodes.Count
+        value = parentnode.Nodes.Count
         Dim keyvalue As String
         keyvalue = index & "." & value - 1
-        newid = temp2.ID    'check it whether or not it is id
+        parentid = parentnode.ID    'check it whether or not it is id
         sqlcmd.Connection = dbconn
         sqlcmd.Connection.Open()
         Try
@@ -138,7 +138,7 @@ Public Class MenuAdmin
             sqlcmd.Parameters.Clear()
             sqlcmd.Parameters.Add(New SqlParameter("@key", keyvalue))
             sqlcmd.Parameters.Add(New SqlParameter("@name", txtname.Text))
-            sqlcmd.Parameters.Add(New SqlParameter("@parentid", newid))
+            sqlcmd.Parameters.Add(New SqlParameter("@parentid", parentid))
             sqlcmd.Parameters.Add(New SqlParameter("@url", txturl.Text))
             sqlcmd.ExecuteNonQuery()
             sqlcmd.Parameters.Clear()
